@@ -1,0 +1,23 @@
+Imports System.Xml
+Public Class ImageHelper
+
+    Public Shared Function Load(ByVal File As String) As XmlDocument
+        Dim Info As New IO.FileInfo(File)
+
+        Dim image As New XmlDocument
+        ' External DTDs and entities are not fetched while loading.
+        image.XmlResolver = Nothing
+        image.Load(File)
+        Dim xImages As XmlNodeList = image.GetElementsByTagName("Image")
+
+
+        Dim Pos As String
+        For Index As Integer = 0 To xImages.Count - 1
+            Pos = xImages.Item(Index).Attributes("Source").Value
+            ' Makes each Source relative to the skin file's folder, e.g. "face.png" in
+            ' C:\Skins\a.xml becomes C:\Skins\face.png.
+            xImages.Item(Index).Attributes("Source").Value = Info.DirectoryName & "\" & Pos
+        Next
+        Return image
+    End Function
+End Class
