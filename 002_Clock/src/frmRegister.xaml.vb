@@ -16,8 +16,8 @@ Partial Public Class frmRegister
             Exit Sub
         End If
 
-        Register.a(txtFirstName.Text, txtLastName.Text, txtSerialNumber.Text)
-        ' The form closes only after all three fields are non-empty and Register.a returns.
+        Register.Save(txtFirstName.Text, txtLastName.Text, txtSerialNumber.Text)
+        ' The form closes only after all three fields are non-empty and Register.Save returns.
         Me.Close()
     End Sub
 End Class
