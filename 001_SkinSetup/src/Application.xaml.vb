@@ -32,7 +32,8 @@ Partial Public Class Application
 
             Dim result = MessageBox.Show("Clock Screensaver Skin Successfully Instaled.", "Skin Setup", _
                     MessageBoxButton.OK, MessageBoxImage.Information)
-            
+            ' No window was opened, so nothing else ends the application.
+            Application.Current.Shutdown()
         Else
             Dim dialog As New Window1
             ' Blocks until the window is closed.
