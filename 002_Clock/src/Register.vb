@@ -132,8 +132,8 @@ Public Class Register
 
         End Try
 
-        ' Counts days from today to the folder's creation time, so a folder made 10 days ago gives
-        ' -10. If the folder can't be read, dtCreated keeps the default Date.
-        Return DateDiff(DateInterval.Day, Today, dtCreated)
+        ' Counts days from the folder's creation time to today, so a folder made 10 days ago gives
+        ' 10. If the folder can't be read, dtCreated keeps the default Date.
+        Return DateDiff(DateInterval.Day, dtCreated, Today)
     End Function
 End Class

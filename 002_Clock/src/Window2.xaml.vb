@@ -61,7 +61,7 @@ Public Class Window2
     End Sub
 
     Private Sub List1_SelectionChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles List1.SelectionChanged
-
+        Call LoadSkin(CStr(List1.SelectedItem))
     End Sub
 
     Private Sub LoadSkin(ByVal SkinName As String)
@@ -108,6 +108,12 @@ Public Class Window2
         canvasSecond = CloneUsingXaml(DirectCast(canvasSkin2.FindName("Second"), Canvas))
         canvasSecond.HorizontalAlignment = Windows.HorizontalAlignment.Center
         canvasSecond.VerticalAlignment = Windows.VerticalAlignment.Center
+
+        Preview.Children.Clear()
+        Preview.Children.Add(canvasBackground)
+        Preview.Children.Add(canvasHour)
+        Preview.Children.Add(canvasMinute)
+        Preview.Children.Add(canvasSecond)
 
         Call Rotate()
 

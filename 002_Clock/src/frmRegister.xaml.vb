@@ -20,4 +20,8 @@ Partial Public Class frmRegister
         ' The form closes only after all three fields are non-empty and Register.Save returns.
         Me.Close()
     End Sub
+
+    Private Sub btnClose_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles btnClose.Click
+        Me.Close()
+    End Sub
 End Class
