@@ -28,6 +28,7 @@ Partial Public Class Application
                     End If
                 Next
             End Using
+            If coreKey IsNot Nothing Then coreKey.Close()
 
 
             Dim result = MessageBox.Show("Clock Screensaver Skin Successfully Instaled.", "Skin Setup", _

@@ -30,6 +30,7 @@ Partial Public Class Window1
                 End If
             Next
         End Using
+        If coreKey IsNot Nothing Then coreKey.Close()
 
 
         Dim result = MessageBox.Show("Clock Screensaver Skin Successfully Instaled.", "Skin Setup", _

@@ -8,23 +8,29 @@ Public Class ConfigHelper
         modMain.Config.Path = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\SeltaZo\Clock Screensaver\"
 
         CU = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\SeltaZo\Clock")
-        ' A missing value comes back as Nothing, which these conversions turn into 0 or False.
+        If LM IsNot Nothing Then LM.Close()
+        ' Without the key, as on a first run, the defaults stay.
+        If CU Is Nothing Then Exit Sub
+        ' A missing value comes back as Nothing, which these conversions turn into 0 or False; a
+        ' missing Skin keeps the current one.
         modMain.Config.After = Convert.ToInt32(CU.GetValue("After"))
         modMain.Config.Change = Convert.ToBoolean(CU.GetValue("Change"))
         modMain.Config.Random = Convert.ToBoolean(CU.GetValue("Random"))
-        modMain.Config.Skin = CU.GetValue("Skin").ToString
+        modMain.Config.Skin = CU.GetValue("Skin", modMain.Config.Skin).ToString
+        CU.Close()
     End Sub
     Public Shared Sub Save()
 
 
         Dim CU As Microsoft.Win32.RegistryKey
-        ' The key is opened writable. Every value is stored as a string, so Load converts each one
-        ' back.
-        CU = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\SeltaZo\Clock", True)
+        ' The key is opened writable, and made if missing. Every value is stored as a string, so
+        ' Load converts each one back.
+        CU = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\SeltaZo\Clock")
         CU.SetValue("After", modMain.Config.After.ToString)
         CU.SetValue("Change", modMain.Config.Change.ToString)
         CU.SetValue("Random", modMain.Config.Random.ToString)
         CU.SetValue("Skin", modMain.Config.Skin.ToString)
+        CU.Close()
 
 
     End Sub

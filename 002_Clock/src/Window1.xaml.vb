@@ -135,10 +135,9 @@ Public Class Window1
         If modMain.Config.Change Then
             If modMain.Config.Random Then
                 Randomize(Now.Millisecond)
-                ' Convert.ToInt32 rounds to nearest, so indexes run from 0 to Count-1 but the
-                ' first and last come up about half as often as the others.
-                Dim s As Single = Rnd() * (lstSkins.Count - 1)
-                Dim i As Integer = Convert.ToInt32(s)
+                ' Int drops the fraction, so each index from 0 to Count-1 is equally likely.
+                Dim s As Single = Rnd() * lstSkins.Count
+                Dim i As Integer = CInt(Int(s))
 
                 modMain.Config.Skin = lstSkins(i)
 

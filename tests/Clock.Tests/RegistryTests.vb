@@ -31,7 +31,7 @@ Public Class RegistryTests
 
     <Fact>
     Public Sub SaveThenLoadGivesBackTheSettings()
-        Registry.CurrentUser.CreateSubKey(KeyName).Close()
+        Registry.CurrentUser.DeleteSubKeyTree(KeyName, False)
         modMain.Config = New Configuration With {.After = 7, .Change = False, .Random = False, .Skin = "Wood"}
         ConfigHelper.Save()
         modMain.Config = New Configuration
@@ -43,6 +43,18 @@ Public Class RegistryTests
         Assert.False(modMain.Config.Random)
         Assert.Equal("Wood", modMain.Config.Skin)
         Assert.Equal(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\SeltaZo\Clock Screensaver\", modMain.Config.Path)
+    End Sub
+
+    <Fact>
+    Public Sub LoadKeepsTheDefaultSkinWhenNoneIsStored()
+        Registry.CurrentUser.DeleteSubKeyTree(KeyName, False)
+        modMain.Config = New Configuration
+        ConfigHelper.Load()
+        Assert.Equal("Clock1", modMain.Config.Skin)
+
+        Registry.CurrentUser.CreateSubKey(KeyName).Close()
+        ConfigHelper.Load()
+        Assert.Equal("Clock1", modMain.Config.Skin)
     End Sub
 
     <Fact>
