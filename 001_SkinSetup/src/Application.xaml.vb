@@ -12,15 +12,15 @@ Partial Public Class Application
 
         'Application is run
         ' Process command line args
-        Dim startupUri As String
+        Dim filename As String
         If e.Args IsNot Nothing AndAlso e.Args.Length > 0 Then
             ' Only the first argument is read and any others are ignored.
-            startupUri = e.Args(0)
+            filename = e.Args(0)
 
             Dim coreKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\SeltaZo\Clock")
             Dim skinLocation = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\SeltaZo\Clock Screensaver\Skins\"
 
-            Using zipFile = Ionic.Zip.ZipFile.Read(startupUri)
+            Using zipFile = Ionic.Zip.ZipFile.Read(filename)
                 For Each zipEntry In zipFile
                     If IsInsideFolder(skinLocation, zipEntry.FileName) Then
                         ' Existing files with the same names are replaced without asking.
@@ -31,7 +31,7 @@ Partial Public Class Application
             If coreKey IsNot Nothing Then coreKey.Close()
 
 
-            Dim result = MessageBox.Show("Clock Screensaver Skin Successfully Instaled.", "Skin Setup", _
+            MessageBox.Show("Clock Screensaver Skin Successfully Instaled.", "Skin Setup", _
                     MessageBoxButton.OK, MessageBoxImage.Information)
             ' No window was opened, so nothing else ends the application.
             Application.Current.Shutdown()

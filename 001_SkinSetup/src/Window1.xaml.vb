@@ -33,7 +33,7 @@ Partial Public Class Window1
         If coreKey IsNot Nothing Then coreKey.Close()
 
 
-        Dim result = MessageBox.Show("Clock Screensaver Skin Successfully Instaled.", "Skin Setup", _
+        MessageBox.Show("Clock Screensaver Skin Successfully Instaled.", "Skin Setup", _
                 MessageBoxButton.OK, MessageBoxImage.Information)
 
         Me.Close()
