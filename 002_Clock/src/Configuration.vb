@@ -29,7 +29,7 @@ Public Class ConfigHelper
         CU.SetValue("After", modMain.Config.After.ToString)
         CU.SetValue("Change", modMain.Config.Change.ToString)
         CU.SetValue("Random", modMain.Config.Random.ToString)
-        CU.SetValue("Skin", modMain.Config.Skin.ToString)
+        CU.SetValue("Skin", modMain.Config.Skin)
         CU.Close()
 
 

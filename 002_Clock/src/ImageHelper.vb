@@ -4,20 +4,20 @@ Public Class ImageHelper
     Public Shared Function Load(ByVal File As String) As XmlDocument
         Dim Info As New IO.FileInfo(File)
 
-        Dim image As New XmlDocument
+        Dim skin As New XmlDocument
         ' External DTDs and entities are not fetched while loading.
-        image.XmlResolver = Nothing
-        image.Load(File)
-        Dim xImages As XmlNodeList = image.GetElementsByTagName("Image")
+        skin.XmlResolver = Nothing
+        skin.Load(File)
+        Dim xImages As XmlNodeList = skin.GetElementsByTagName("Image")
 
 
-        Dim Pos As String
+        Dim source As String
         For Index As Integer = 0 To xImages.Count - 1
-            Pos = xImages.Item(Index).Attributes("Source").Value
+            source = xImages.Item(Index).Attributes("Source").Value
             ' Makes each Source relative to the skin file's folder, e.g. "face.png" in
             ' C:\Skins\a.xml becomes C:\Skins\face.png.
-            xImages.Item(Index).Attributes("Source").Value = Info.DirectoryName & "\" & Pos
+            xImages.Item(Index).Attributes("Source").Value = Info.DirectoryName & "\" & source
         Next
-        Return image
+        Return skin
     End Function
 End Class

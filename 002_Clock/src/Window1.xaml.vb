@@ -136,8 +136,7 @@ Public Class Window1
             If modMain.Config.Random Then
                 Randomize(Now.Millisecond)
                 ' Int drops the fraction, so each index from 0 to Count-1 is equally likely.
-                Dim s As Single = Rnd() * lstSkins.Count
-                Dim i As Integer = CInt(Int(s))
+                Dim i As Integer = CInt(Int(Rnd() * lstSkins.Count))
 
                 modMain.Config.Skin = lstSkins(i)
 
@@ -171,7 +170,7 @@ Public Class Window1
         Try
             ' Wall and Glass are optional: if one is missing it throws inside the Try and is
             ' skipped. Background and the hands have no Try, so a skin without them stops loading.
-            canvasWall = CType(CloneUsingXaml(CType(canvasSkin.FindName("Wall"), Canvas)), Canvas)
+            canvasWall = CType(CloneUsingXaml(canvasSkin.FindName("Wall")), Canvas)
             canvasWall.HorizontalAlignment = Windows.HorizontalAlignment.Stretch
             canvasWall.VerticalAlignment = Windows.VerticalAlignment.Stretch
             canvasWall.Margin = New Thickness(0)
@@ -181,22 +180,22 @@ Public Class Window1
         End Try
 
         'background
-        canvasBackground = CType(CloneUsingXaml(CType(canvasSkin.FindName("Background"), Canvas)), Canvas)
+        canvasBackground = CType(CloneUsingXaml(canvasSkin.FindName("Background")), Canvas)
         canvasBackground.HorizontalAlignment = Windows.HorizontalAlignment.Center
         canvasBackground.VerticalAlignment = Windows.VerticalAlignment.Center
 
         'hour hand
-        canvasHour = CType(CloneUsingXaml(CType(canvasSkin.FindName("Hour"), Canvas)), Canvas)
+        canvasHour = CType(CloneUsingXaml(canvasSkin.FindName("Hour")), Canvas)
         canvasHour.HorizontalAlignment = Windows.HorizontalAlignment.Center
         canvasHour.VerticalAlignment = Windows.VerticalAlignment.Center
 
         'minute hand
-        canvasMinute = CType(CloneUsingXaml(CType(canvasSkin.FindName("Minute"), Canvas)), Canvas)
+        canvasMinute = CType(CloneUsingXaml(canvasSkin.FindName("Minute")), Canvas)
         canvasMinute.HorizontalAlignment = Windows.HorizontalAlignment.Center
         canvasMinute.VerticalAlignment = Windows.VerticalAlignment.Center
 
         'second hand
-        canvasSecond = CType(CloneUsingXaml(CType(canvasSkin.FindName("Second"), Canvas)), Canvas)
+        canvasSecond = CType(CloneUsingXaml(canvasSkin.FindName("Second")), Canvas)
         canvasSecond.HorizontalAlignment = Windows.HorizontalAlignment.Center
         canvasSecond.VerticalAlignment = Windows.VerticalAlignment.Center
 
@@ -209,7 +208,7 @@ Public Class Window1
 
         'glass
         Try
-            canvasGlass = CType(CloneUsingXaml(CType(canvasSkin.FindName("Glass"), Canvas)), Canvas)
+            canvasGlass = CType(CloneUsingXaml(canvasSkin.FindName("Glass")), Canvas)
             canvasGlass.HorizontalAlignment = Windows.HorizontalAlignment.Center
             canvasGlass.VerticalAlignment = Windows.VerticalAlignment.Center
 

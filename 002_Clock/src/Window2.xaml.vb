@@ -79,33 +79,33 @@ Public Class Window2
         ' load skin
         '=============================
 
-        Dim canvasSkin2 As Canvas
+        Dim canvasSkin As Canvas
 
-        Dim fname As String = Config.Path & "Skins\"
+        Dim dirname As String = Config.Path & "Skins\"
 
-        Dim xml As XmlDocument = ImageHelper.Load(fname & SkinName & ".xaml")
+        Dim xml As XmlDocument = ImageHelper.Load(dirname & SkinName & ".xaml")
         Dim Txt As String = xml.OuterXml
         Dim reader As XmlTextReader = New XmlTextReader(New System.IO.StringReader(Txt))
         ' With DTDs prohibited, a skin file that carries a DTD makes the read throw instead of
         ' being processed.
         reader.DtdProcessing = DtdProcessing.Prohibit
-        canvasSkin2 = DirectCast(System.Windows.Markup.XamlReader.Load(reader), Canvas)
+        canvasSkin = DirectCast(System.Windows.Markup.XamlReader.Load(reader), Canvas)
 
         ' The skin must name canvases Background, Hour, Minute and Second; if one is missing,
         ' the clone gets Nothing and fails.
-        canvasBackground = CloneUsingXaml(DirectCast(canvasSkin2.FindName("Background"), Canvas))
+        canvasBackground = CloneUsingXaml(canvasSkin.FindName("Background"))
         canvasBackground.HorizontalAlignment = Windows.HorizontalAlignment.Center
         canvasBackground.VerticalAlignment = Windows.VerticalAlignment.Center
 
-        canvasHour = CloneUsingXaml(DirectCast(canvasSkin2.FindName("Hour"), Canvas))
+        canvasHour = CloneUsingXaml(canvasSkin.FindName("Hour"))
         canvasHour.HorizontalAlignment = Windows.HorizontalAlignment.Center
         canvasHour.VerticalAlignment = Windows.VerticalAlignment.Center
 
-        canvasMinute = CloneUsingXaml(DirectCast(canvasSkin2.FindName("Minute"), Canvas))
+        canvasMinute = CloneUsingXaml(canvasSkin.FindName("Minute"))
         canvasMinute.HorizontalAlignment = Windows.HorizontalAlignment.Center
         canvasMinute.VerticalAlignment = Windows.VerticalAlignment.Center
 
-        canvasSecond = CloneUsingXaml(DirectCast(canvasSkin2.FindName("Second"), Canvas))
+        canvasSecond = CloneUsingXaml(canvasSkin.FindName("Second"))
         canvasSecond.HorizontalAlignment = Windows.HorizontalAlignment.Center
         canvasSecond.VerticalAlignment = Windows.VerticalAlignment.Center
 
